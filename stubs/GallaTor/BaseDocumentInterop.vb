@@ -40,11 +40,13 @@ Namespace Objets.Editions
         End Sub
 
         ''' <summary>
-        ''' Imprime <paramref name="entity"/> : annulé si Cancel, enregistré si Handled, sinon non écrit.
+        ''' Imprime <paramref name="entity"/> : annulé si Cancel, enregistré si Handled, sinon non
+        ''' écrit, comme quand le document ne nomme aucun modèle.
         ''' </summary>
         Public Function Imprimer(entity As T, mode As ModeEditionDocument, editHistoView As IEditHistoSuivi) As ResultatImpression Implements IDocumentEdition(Of T).Imprimer
             Dim chargement As New LoadingDocumentsInteropEventArgs()
             OnLoadingDocuments(chargement)
+            If String.IsNullOrEmpty(chargement.ModeleFileName) Then Return New ResultatImpression(entity, Description, Nothing, False)
             _Document = New TDocument()
             Try
                 _Document.Ouvrir(chargement.ModeleFileName)

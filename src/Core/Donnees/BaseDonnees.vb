@@ -2,7 +2,6 @@ Imports System.IO
 Imports System.Text.Json
 Imports System.Text.Json.Serialization
 Imports System.Text.Json.Serialization.Metadata
-Imports GallaTor.Objets.References
 Imports Lordaren.Core.Entities
 Imports Lordaren.Elevage.Objets.Arsoe
 Imports Lordaren.Elevage.Objets.Statistiques
@@ -72,8 +71,7 @@ Namespace Core.Donnees
 
         ''' <summary>Les propriétés calculées ne s'écrivent pas ; une année s'écrit par sa valeur.</summary>
         Private Shared Sub IgnorerProprietesCalculees(info As JsonTypeInfo)
-            If info.Kind <> JsonTypeInfoKind.Object OrElse info.Type Is GetType(Annee) Then Return
-            For Each propriete As JsonPropertyInfo In info.Properties.Where(Function(p) p.Set Is Nothing).ToList()
+            For Each propriete As JsonPropertyInfo In info.Properties.Where(Function(p) p.Set Is Nothing AndAlso p.AssociatedParameter Is Nothing).ToList()
                 info.Properties.Remove(propriete)
             Next
         End Sub

@@ -520,25 +520,25 @@ Namespace Facturation.Editions.Documents.GaldeNia
                 If cotisation.TauxMouvementElectronique = 0 Then
                     If cotisation.AdherantNotificationElectronique Then
                         strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous ne bénéficiez pas de la réduction de cotisation de {1:C2} HT par bovin.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
                     Else
                         strInfoRemise = "N'étant pas inscrit à un service de déclaration par voie électronique en {1}, vous ne bénéficiez pas de la remise de {0:C2} HT par bovin.". _
-                                ToFormatInvariant(0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(0.08D, anneeCotis.Notation4Chiffres)
                     End If
 
                 ElseIf cotisation.TauxMouvementElectronique > 0 And cotisation.TauxMouvementElectronique < (totCot.TauxMinRemiseNotifElectronique / 100) Then
                     If cotisation.AvecRemiseNotifElectronique Then
                         strInfoRemise = "Malgré seulement {0} de notifications saisies par internet en {2}, vous bénéficiez exceptionnellement de la réduction de cotisation qui représente {1:C2} HT cette année.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique,
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique,
                                                   cotisation.NombreBovins * 0.08D, anneeCotis.Notation4Chiffres)
                     Else
                         strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous ne bénéficiez pas de la réduction de cotisation de {1:C2} HT par bovin cette année.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
                     End If
 
                 ElseIf cotisation.TauxMouvementElectronique >= (totCot.TauxMinRemiseNotifElectronique / 100) Then
                     strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous bénéficiez de la réduction de cotisation qui représente {1:C2} HT cette année.". _
-                                    ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique,
+                                    ToFormat(cotisation.LibelleTauxMouvementElectronique,
                                                       cotisation.NombreBovins * 0.08D, anneeCotis.Notation4Chiffres)
                 End If
                 .FormFieldSetValue("InfoRemise", strInfoRemise)
@@ -768,25 +768,25 @@ Namespace Facturation.Editions.Documents.GaldeNia
                 If cotisation.TauxMouvementElectronique = 0 Then
                     If cotisation.AdherantNotificationElectronique Then
                         strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous ne bénéficiez pas de la réduction de cotisation de {1:C2} HT par bovin.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
                     Else
                         strInfoRemise = "N'étant pas inscrit à un service de déclaration par voie électronique en {1}, vous ne bénéficiez pas de la remise de {0:C2} HT par bovin.". _
-                                ToFormatInvariant(0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(0.08D, anneeCotis.Notation4Chiffres)
                     End If
 
                 ElseIf cotisation.TauxMouvementElectronique > 0 And cotisation.TauxMouvementElectronique < (totCot.TauxMinRemiseNotifElectronique / 100) Then
                     If cotisation.AvecRemiseNotifElectronique Then
                         strInfoRemise = "Malgré seulement {0} de notifications saisies par internet en {2}, vous bénéficiez exceptionnellement de la réduction de cotisation qui représente {1:C2} HT cette année.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique,
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique,
                                                   cotisation.NombreBovins * 0.08D, anneeCotis.Notation4Chiffres)
                     Else
                         strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous ne bénéficiez pas de la réduction de cotisation de {1:C2} HT par bovin cette année.". _
-                                ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
+                                ToFormat(cotisation.LibelleTauxMouvementElectronique, 0.08D, anneeCotis.Notation4Chiffres)
                     End If
 
                 ElseIf cotisation.TauxMouvementElectronique >= (totCot.TauxMinRemiseNotifElectronique / 100) Then
                     strInfoRemise = "Avec {0} de notifications saisies par internet en {2}, vous bénéficiez de la réduction de cotisation qui représente {1:C2} HT cette année.". _
-                                    ToFormatInvariant(cotisation.LibelleTauxMouvementElectronique,
+                                    ToFormat(cotisation.LibelleTauxMouvementElectronique,
                                                       cotisation.NombreBovins * 0.08D, anneeCotis.Notation4Chiffres)
                 End If
                 .FormFieldSetValue("InfoRemise", strInfoRemise)
