@@ -27,16 +27,19 @@ Public NotInheritable Class Essai
 
     Public ReadOnly Property Services As IServiceProvider
 
-    ''' <summary>Lance la commande avec <paramref name="reponses"/> sur l'entrée standard ; rend les résultats et ce qui est affiché.</summary>
+    ''' <summary>Lance la commande avec <paramref name="reponses"/> sur l'entrée standard ; rend les résultats et ce qui est affiché, erreurs comprises.</summary>
     Public Function LancerEnRepondant(reponses As String, ParamArray args As String()) As (Resultats As IList(Of ResultatImpression), Console As String)
         Dim sortie As New StringWriter()
         Dim ancienneSortie As TextWriter = Console.Out
+        Dim ancienneErreur As TextWriter = Console.Error
         Console.SetIn(New StringReader(reponses))
         Console.SetOut(sortie)
+        Console.SetError(sortie)
         Try
             Return (Program.Executer(Services, args), sortie.ToString())
         Finally
             Console.SetOut(ancienneSortie)
+            Console.SetError(ancienneErreur)
         End Try
     End Function
 
