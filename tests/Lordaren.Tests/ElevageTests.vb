@@ -12,11 +12,7 @@ Public Class ElevageTests
     Private Shared ReadOnly AnneeCourante As String = Aujourdhui.Year.ToString(Globalization.CultureInfo.InvariantCulture)
 
     Private Shared Function Bovin(numero As String, sexe As String, naissance As Date, ParamArray paires As Object()) As Dictionary(Of String, Object)
-        Dim objet As Dictionary(Of String, Object) = O("NumeroNational", numero, "Nom", "NOM" & numero, "Sexe", sexe, "DateNaissance", naissance)
-        For Each paire As KeyValuePair(Of String, Object) In O(paires)
-            objet(paire.Key) = paire.Value
-        Next
-        Return objet
+        Return Avec(O("NumeroNational", numero, "Nom", "NOM" & numero, "Sexe", sexe, "DateNaissance", naissance), paires)
     End Function
 
     Private Shared Function Edition(numero As String, dateEdition As Date) As Dictionary(Of String, Object)

@@ -64,6 +64,14 @@ Public NotInheritable Class Essai
         Return objet
     End Function
 
+    ''' <summary>L'objet, dont les paires données remplacent ou complètent les propriétés.</summary>
+    Public Shared Function Avec(objet As Dictionary(Of String, Object), ParamArray paires As Object()) As Dictionary(Of String, Object)
+        For Each paire As KeyValuePair(Of String, Object) In O(paires)
+            objet(paire.Key) = paire.Value
+        Next
+        Return objet
+    End Function
+
     Public Shared Function Numero(type As String, numeroDetenteur As String) As Dictionary(Of String, Object)
         Return O("TypeTiers", type, "NumeroDetenteur", numeroDetenteur)
     End Function
@@ -74,15 +82,11 @@ Public NotInheritable Class Essai
 
     ''' <summary>Un cheptel de Rennes, ses adresses et les propriétés données en plus.</summary>
     Public Shared Function UnCheptel(numeroDetenteur As String, ParamArray paires As Object()) As Dictionary(Of String, Object)
-        Dim objet As Dictionary(Of String, Object) = O("NumeroTiers", Numero("Cheptel", numeroDetenteur), "Destinataire1", "GAEC " & numeroDetenteur,
-                                                      "AdresseVoie", "1 rue du Cheptel", "CodePostalCommune", "35000 RENNES",
-                                                      "AdresseFacturation", O("Destinataire1", "FACTURATION " & numeroDetenteur, "AdresseVoie", "2 rue de la Facture", "CodePostalCommune", "35700 RENNES"),
-                                                      "AdresseSite", O("TypeExploitationBdni", "10"), "InfoCheptel", O("EstAdherantFiliation", True),
-                                                      "Productions", {O("Code", "B", "DateDebut", New Date(2000, 1, 1))})
-        For Each paire As KeyValuePair(Of String, Object) In O(paires)
-            objet(paire.Key) = paire.Value
-        Next
-        Return objet
+        Return Avec(O("NumeroTiers", Numero("Cheptel", numeroDetenteur), "Destinataire1", "GAEC " & numeroDetenteur,
+                      "AdresseVoie", "1 rue du Cheptel", "CodePostalCommune", "35000 RENNES",
+                      "AdresseFacturation", O("Destinataire1", "FACTURATION " & numeroDetenteur, "AdresseVoie", "2 rue de la Facture", "CodePostalCommune", "35700 RENNES"),
+                      "AdresseSite", O("TypeExploitationBdni", "10"), "InfoCheptel", O("EstAdherantFiliation", True),
+                      "Productions", {O("Code", "B", "DateDebut", New Date(2000, 1, 1))}), paires)
     End Function
 
 #End Region

@@ -14,22 +14,14 @@ Public Class FacturationTests
     End Function
 
     Private Shared Function Facture(id As Integer, tiers As String, ParamArray paires As Object()) As Dictionary(Of String, Object)
-        Dim objet As Dictionary(Of String, Object) = O("IdFacture", id, "Annee", An(2020), "NumeroOrdre", id, "NumeroTiers", Numero("Cheptel", tiers),
-                                                      "DateCreation", New Date(2020, 2, 10), "DateLimitePaiement", New Date(2016, 4, 30), "TypeFacture", "F",
-                                                      "LibelleTypePrestation", "Prestation", "Lignes", {M(100, 20)}, "Total", M(100, 20), "Net", M(100, 20))
-        For Each paire As KeyValuePair(Of String, Object) In O(paires)
-            objet(paire.Key) = paire.Value
-        Next
-        Return objet
+        Return Avec(O("IdFacture", id, "Annee", An(2020), "NumeroOrdre", id, "NumeroTiers", Numero("Cheptel", tiers),
+                      "DateCreation", New Date(2020, 2, 10), "DateLimitePaiement", New Date(2016, 4, 30), "TypeFacture", "F",
+                      "LibelleTypePrestation", "Prestation", "Lignes", {M(100, 20)}, "Total", M(100, 20), "Net", M(100, 20)), paires)
     End Function
 
     Private Shared Function Cotisation(id As Integer, facture As Integer, ParamArray paires As Object()) As Dictionary(Of String, Object)
-        Dim objet As Dictionary(Of String, Object) = O("IdCotisation", id, "IdFacture", facture, "NumeroTiers", Numero("Cheptel", "35000001"), "CodeOrganisme", "CAIAE",
-                                                      "CodeTypeCotisation", "BOV", "Annee", An(2016), "Campagne", An(2016), "TypeFacture", "F")
-        For Each paire As KeyValuePair(Of String, Object) In O(paires)
-            objet(paire.Key) = paire.Value
-        Next
-        Return objet
+        Return Avec(O("IdCotisation", id, "IdFacture", facture, "NumeroTiers", Numero("Cheptel", "35000001"), "CodeOrganisme", "CAIAE",
+                      "CodeTypeCotisation", "BOV", "Annee", An(2016), "Campagne", An(2016), "TypeFacture", "F"), paires)
     End Function
 
     ''' <summary>
