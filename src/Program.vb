@@ -163,6 +163,9 @@ Public Module Program
         If cotisation Is Nothing Then Throw New ArgumentException($"Cotisation inconnue : {id}.")
         Dim annee As Annee = If(options.Contains("--annee"), New Annee(LireEntier(options("--annee").Last())), cotisation.Annee)
         Dim vue As IEditHistoSuivi = SuiviDeRang(cotisation.Facture, options)
+        If vue Is Nothing AndAlso {ModeEditionDocument.Historique, ModeEditionDocument.Reimpression, ModeEditionDocument.Consultation}.Contains(mode) Then
+            Throw New ArgumentException($"Le mode {mode} attend --rang.")
+        End If
         Select Case positionnels(0)
             Case "cotisation-bovine"
                 Return Imprimer(New Doc_Lettre_Cotis_Bovine_GaldeNia(services, 1, annee), cotisation, mode, vue)
