@@ -46,7 +46,7 @@ Public Class FacturationTests
                 Facture(1, "35000001", "IdCommande", 1, "Lignes", {M(80, 16), M(20, 4)}, "Remise", M(10, 2), "Total", M(0, 0), "Net", M(0, 0),
                         "EditionLettreAnomalie", O("Suivis", {O("DateHeureEdition", New Date(2020, 3, 2), "Rang", 0)})),
                 Facture(2, "35000002"),
-                Facture(3, "35000002", "IdComplementCotisation", 10),
+                Facture(3, "35000002", "IdComplementCotisation", 10, "Total", M(0, 0), "Net", M(0, 0)),
                 Facture(4, "35000001", "IdComplementCotisation", 11),
                 Facture(5, "35000001", "Annee", An(2016), "Lignes", {M(300, 60)}, "Total", M(300, 60), "Net", M(300, 60), "MontantRegle", 60, "EditionAppelCotisation", appel),
                 Facture(6, "35000001", "TypeFacture", "P", "DemandeFacturation", O("DateReglement", New Date(2016, 5, 10)))},

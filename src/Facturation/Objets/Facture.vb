@@ -26,8 +26,8 @@ Namespace Facturation.Objets
         Public Property DemandeFacturation As DemandeFacturation
         Public Property Lignes As New List(Of Montant)
         Public Property Remise As Montant
-        Public Property Total As Montant
-        Public Property Net As Montant
+        Public Property Total As New Montant
+        Public Property Net As New Montant
         Public Property MontantRegle As Decimal
         Public Property EditionAppelCotisation As EditHistoFact
         Public Property EditionLettreAnomalie As EditHistoFact
@@ -91,10 +91,16 @@ Namespace Facturation.Objets
 
 #Region " Méthodes "
 
-        ''' <summary>Recalcule le total depuis les lignes, puis le net, remise déduite.</summary>
+        ''' <summary>
+        ''' Recalcule le total depuis les lignes, puis le net, remise déduite, dans les montants déjà
+        ''' portés par la facture : qui les a lus avant l'appel voit les nouveaux.
+        ''' </summary>
         Public Sub RecalculTotaux()
-            Total = Montant.Somme(Of Montant)(Lignes)
-            Net = If(Remise Is Nothing, Total, New Montant With {.Ht = Total.Ht - Remise.Ht, .Tva = Total.Tva - Remise.Tva})
+            Dim somme As Montant = Montant.Somme(Of Montant)(Lignes)
+            Total.Ht = somme.Ht
+            Total.Tva = somme.Tva
+            Net.Ht = Total.Ht - If(Remise?.Ht, 0D)
+            Net.Tva = Total.Tva - If(Remise?.Tva, 0D)
         End Sub
 
         Public Overrides Function ToString() As String
