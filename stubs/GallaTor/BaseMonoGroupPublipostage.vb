@@ -103,9 +103,12 @@ Namespace Objets.Editions
             _Elements.Remove(entity)
         End Sub
 
+        ''' <summary>Chaque élément trouvé est ajouté comme par InternalAjouterElement.</summary>
         Protected Sub InternalRechercheMasseResult(entities As IEnumerable(Of T))
             ArgumentNullException.ThrowIfNull(entities)
-            _Elements.AddRange(entities.Where(Function(entity) Not _Elements.Contains(entity)))
+            For Each entity As T In entities
+                InternalAjouterElement(entity)
+            Next
         End Sub
 
 #End Region

@@ -124,7 +124,8 @@ Public Class ElevageTests
     Public Sub La_recherche_en_masse_filtre_departement_adhesion_et_editions_depuis_la_date_limite()
         Dim bovins As Object = {Bovin("FR09", "F", Aujourdhui.AddYears(-3))}
         Dim essai As Essai = Donnees(UnCheptel("35000003", "InfoCheptel", O("EstAdherantHcp", True), "Bovins", bovins),
-                                     UnCheptel("35000004", "InfoCheptel", O("EstAdherantCpl", True), "Bovins", bovins),
+                                     UnCheptel("35000004", "InfoCheptel", O("EstAdherantCpl", True, "EstAdherantFiliation", True), "Bovins", bovins),
+                                     UnCheptel("35000010", "InfoCheptel", O("EstAdherantCpl", True), "Bovins", bovins),
                                      UnCheptel("22000005", "InfoCheptel", O("EstAdherantHcp", True), "Bovins", bovins),
                                      UnCheptel("35000006", "InfoCheptel", O("EstAdherantHcp", True), "Bovins", bovins),
                                      UnCheptel("35000007", "InfoCheptel", O("EstAdherantHcp", True)),
