@@ -419,7 +419,7 @@ Namespace Facturation.Editions.Documents.GaldeNia
 
         ''' <summary>
         ''' Fills the 2017 letter with the same steps and field names as 2016. Year texts move
-        ''' forward by one, and discount sentences use ToFormatInvariant. It returns False only when
+        ''' forward by one, and discount sentences use ToFormat, as in 2016. It returns False only when
         ''' no detailed CVO data exists.
         ''' </summary>
         Private Shared Function Write2017(e As DocumentWriteDataEventArgs(Of Cotisation, WordDocument)) As Boolean
