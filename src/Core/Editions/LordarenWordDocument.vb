@@ -1,6 +1,9 @@
 Imports System.IO.Abstractions
+Imports GallaTor.Domain.Entities
+Imports GallaTor.Extensions
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Office.Interop
+Imports Lordaren.Core.Entities
 Imports Microsoft.Extensions.Configuration
 Imports Microsoft.Extensions.DependencyInjection
 
@@ -38,6 +41,25 @@ Namespace Core.Editions
                 Return fileSystem.Path.GetFullPath(_Services.GetRequiredService(Of IConfiguration)()("Lordaren:Sortie"))
             End Get
         End Property
+
+#End Region
+
+#Region " Méthodes "
+
+        ''' <summary>
+        ''' Écrit le numéro du tiers (champ Cheptel) et son adresse de courrier, à défaut la sienne.
+        ''' </summary>
+        Protected Shared Sub EcrireCheptel(document As WordDocument, tiers As Tiers)
+            ArgumentNullException.ThrowIfNull(document)
+            ArgumentNullException.ThrowIfNull(tiers)
+            Dim adresse As IAdresse = If(tiers.AdresseCourrier, tiers)
+            With document
+                .FormFieldSetValue("Cheptel", tiers.FormattedNumeroTiers)
+                .FormFieldSetValue("NomEleveur", adresse.Destinataire1)
+                .FormFieldSetValue("Adresse", adresse.AdresseSeuleFormatted.ToPrintString)
+                .FormFieldSetValue("CPVille", adresse.CodePostalCommune)
+            End With
+        End Sub
 
 #End Region
 

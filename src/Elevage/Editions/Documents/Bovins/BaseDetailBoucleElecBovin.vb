@@ -1,4 +1,3 @@
-Imports GallaTor.Domain.Entities
 Imports GallaTor.Extensions
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
@@ -31,12 +30,8 @@ Namespace Elevage.Editions.Documents.Bovins
             Dim boucles As IList(Of BoucleElectronique) = cheptel.GetBouclesCommandees(p)
             If boucles.Count = 0 Then Return False
 
-            Dim adresse As IAdresse = If(cheptel.AdresseCourrier, cheptel)
+            EcrireCheptel(e.Document, cheptel)
             With e.Document
-                .FormFieldSetValue("Cheptel", cheptel.FormattedNumeroTiers)
-                .FormFieldSetValue("NomEleveur", adresse.Destinataire1)
-                .FormFieldSetValue("Adresse", adresse.AdresseSeuleFormatted.ToPrintString)
-                .FormFieldSetValue("CPVille", adresse.CodePostalCommune)
                 .FormFieldSetValue("DateDebut", p.DateDebut.ToShortDateString())
                 .FormFieldSetValue("DateFin", p.DateFin.ToShortDateString())
                 .FormFieldSetValue("NombreTotalN10", nombreTotalN10.ToNumberString)

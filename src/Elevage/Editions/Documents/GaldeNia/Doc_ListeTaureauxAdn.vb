@@ -1,6 +1,4 @@
 Imports System.IO
-Imports GallaTor.Domain.Entities
-Imports GallaTor.Extensions
 Imports GallaTor.Objets.Editions
 Imports GallaTor.Objets.References
 Imports GallaTor.Office.Interop
@@ -60,16 +58,12 @@ Namespace Elevage.Editions.Documents.GaldeNia
             MyBase.OnDocumentBeginWriteData(e)
 
             Dim cheptel As Cheptel = e.DataEntity
-            Dim adresse As IAdresse = If(cheptel.AdresseCourrier, cheptel)
             Dim dateEdition As Date = If(e.ModeEdition = ModeEditionDocument.Historique, e.EditHistoView.DateHeureEdition, Date.Now)
             Dim taureaux As List(Of Bovin) = cheptel.Bovins.Where(Function(bovin) bovin.Sexe = "M" AndAlso bovin.EstPresent(dateEdition) AndAlso
                                                                        bovin.DateNaissance.AddMonths(_LimiteAgeMois) <= dateEdition).
                                                             OrderBy(Function(bovin) bovin.DateNaissance).ToList()
+            EcrireCheptel(e.Document, cheptel)
             With e.Document
-                .FormFieldSetValue("Cheptel", cheptel.FormattedNumeroTiers)
-                .FormFieldSetValue("NomEleveur", adresse.Destinataire1)
-                .FormFieldSetValue("Adresse", adresse.AdresseSeuleFormatted.ToPrintString)
-                .FormFieldSetValue("CPVille", adresse.CodePostalCommune)
                 .FormFieldSetValue("Annee", _Annee.Notation4Chiffres)
                 .FormFieldSetValue("DtEdition", dateEdition.ToShortDateString())
                 For i As Integer = 0 To taureaux.Count - 1
