@@ -109,12 +109,7 @@ Public Module Program
             liste.RechercheEditMasse(If(options.Contains("--max"), LireEntier(options("--max").Last()), Integer.MaxValue), New Departement(options("--masse").Last()),
                                      options.Contains("--hcp"), options.Contains("--cpl"), options.Contains("--cpv"), options.Contains("--cplv"))
         End If
-        For Each numero As String In positionnels.Skip(1)
-            liste.AjouterElement(TrouverCheptel(numero))
-        Next
-        For Each numero As String In options("--sauf")
-            liste.SupprimerElement(TrouverCheptel(numero))
-        Next
+        AjouterEtRetirer(liste, positionnels, options, AddressOf TrouverCheptel)
         Return liste.Imprimer(ModeEditionDocument.Creation, Not options.Contains("--sans-suivi"))
     End Function
 
@@ -132,12 +127,7 @@ Public Module Program
                 If Not bilans.ContainsKey(cheptel) Then bilans(cheptel) = BilanBoucBovinElec.Load(cheptel, periode)
                 Return bilans(cheptel)
             End Function
-        For Each numero As String In positionnels.Skip(1)
-            liste.AjouterElement(bilanDe(numero))
-        Next
-        For Each numero As String In options("--sauf")
-            liste.SupprimerElement(bilanDe(numero))
-        Next
+        AjouterEtRetirer(liste, positionnels, options, bilanDe)
         Return liste.Imprimer(ModeEditionDocument.Creation)
     End Function
 
@@ -183,6 +173,16 @@ Public Module Program
 #End Region
 
 #Region " Recherches "
+
+    ''' <summary>Ajoute les éléments nommés après l'année, puis retire ceux de --sauf.</summary>
+    Private Sub AjouterEtRetirer(Of T)(liste As IEditionPonctuelle(Of T), positionnels As List(Of String), options As ILookup(Of String, String), trouver As Func(Of String, T))
+        For Each numero As String In positionnels.Skip(1)
+            liste.AjouterElement(trouver(numero))
+        Next
+        For Each numero As String In options("--sauf")
+            liste.SupprimerElement(trouver(numero))
+        Next
+    End Sub
 
     Private Function Imprimer(Of T)(document As BaseDocumentInterop(Of T, WordDocument), entity As T, mode As ModeEditionDocument, vue As IEditHistoSuivi) As IList(Of ResultatImpression)
         Using document
