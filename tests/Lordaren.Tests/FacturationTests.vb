@@ -222,7 +222,7 @@ Public Class FacturationTests
             .AvecRemiseNotifElectronique = avecRemise
         End With
 
-        For Each annee As String In {"2016", "2018"}
+        For Each annee As String In {"2016", "2017", "2018"}
             Assert.Contains("InfoRemise : " & phrase, Essai.Texte(essai.Lancer("document", "cotisation-bovine", "20", "--mode", "Apercu", "--annee", annee)))
         Next
     End Sub
