@@ -22,18 +22,18 @@ Namespace Elevage.Editions.Documents.Bovins
         ''' Écrit le cheptel, la période, les totaux et une ligne par boucle commandée dans la
         ''' période ; False, sans rien écrire, quand le cheptel n'en a commandé aucune.
         ''' </summary>
-        Protected Function WriteDocument(e As DocumentWriteDataEventArgs(Of T, WordDocument), entity As T, numeroCheptel As String, p As Periode,
+        Protected Function WriteDocument(e As DocumentWriteDataEventArgs(Of T, WordDocument), entity As T, numeroCheptel As String, periode As Periode,
                                          nombreTotalN10 As Integer, nombreTotalR2 As Integer) As Boolean
             ArgumentNullException.ThrowIfNull(e)
-            ArgumentNullException.ThrowIfNull(p)
+            ArgumentNullException.ThrowIfNull(periode)
             Dim cheptel As Cheptel = BaseDonnees.Courant.Cheptels.First(Function(c) c.NumeroTiers.NumeroDetenteur = numeroCheptel)
-            Dim boucles As IList(Of BoucleElectronique) = cheptel.GetBouclesCommandees(p)
+            Dim boucles As IList(Of BoucleElectronique) = cheptel.GetBouclesCommandees(periode)
             If boucles.Count = 0 Then Return False
 
             EcrireCheptel(e.Document, cheptel)
             With e.Document
-                .FormFieldSetValue("DateDebut", p.DateDebut.ToShortDateString())
-                .FormFieldSetValue("DateFin", p.DateFin.ToShortDateString())
+                .FormFieldSetValue("DateDebut", periode.DateDebut.ToShortDateString())
+                .FormFieldSetValue("DateFin", periode.DateFin.ToShortDateString())
                 .FormFieldSetValue("NombreTotalN10", nombreTotalN10.ToNumberString)
                 .FormFieldSetValue("NombreTotalR2", nombreTotalR2.ToNumberString)
                 For i As Integer = 0 To boucles.Count - 1

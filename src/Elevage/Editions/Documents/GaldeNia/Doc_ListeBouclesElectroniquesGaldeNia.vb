@@ -55,11 +55,11 @@ Namespace Elevage.Editions.Documents.GaldeNia
 
             Dim bilan = e.DataEntity
             ' The period spans the report's own start and end dates.
-            Dim p = New Periode(bilan.DateDebutPeriode, bilan.DateFinPeriode)
+            Dim periode = New Periode(bilan.DateDebutPeriode, bilan.DateFinPeriode)
 
             ' Handled is set only when WriteDocument returns True; otherwise it keeps whatever
             ' value the base handler left.
-            If Me.WriteDocument(e, bilan, bilan.NumeroCheptel, p, bilan.NombreTotalN10, bilan.NombreTotalR2) Then
+            If Me.WriteDocument(e, bilan, bilan.NumeroCheptel, periode, bilan.NombreTotalN10, bilan.NombreTotalR2) Then
                 e.Handled = True
             End If
         End Sub

@@ -15,8 +15,8 @@ Namespace Elevage.Editions.GroupeDocuments.GaldeNia
 
             ' The list document is created with 1 as its second argument and is the only document
             ' in the group.
-            Using docListeTaureauxAdn As New Doc_ListeBouclesElectroniquesGaldeNia(services, 1)
-                MyBase.AddDocument(docListeTaureauxAdn)
+            Using docListeBouclesElectroniques As New Doc_ListeBouclesElectroniquesGaldeNia(services, 1)
+                MyBase.AddDocument(docListeBouclesElectroniques)
             End Using
         End Sub
 
