@@ -24,13 +24,13 @@ Namespace Elevage.Objets.Statistiques
 
         Public ReadOnly Property UbeVache As Decimal
             Get
-                Return CDec(NombreJoursVache) * CoefficientUbeVache / Annee.NombreJours
+                Return NombreJoursVache * CoefficientUbeVache / Annee.NombreJours
             End Get
         End Property
 
         Public ReadOnly Property UbeAutresBovins As Decimal
             Get
-                Return CDec(NombreJoursGenisse + NombreJoursMale) * CoefficientUbeAutreBovin / Annee.NombreJours
+                Return (NombreJoursGenisse + NombreJoursMale) * CoefficientUbeAutreBovin / Annee.NombreJours
             End Get
         End Property
 

@@ -37,7 +37,7 @@ Namespace Facturation.Editions.Documents.GaldeNia
                     Case Else
                         ' Years outside 2016 to 2020 have no template, and this text marks such an
                         ' edition in the description.
-                        Return $"!! ERROR !!"
+                        Return "!! ERROR !!"
 
                 End Select
             End Get

@@ -137,12 +137,11 @@ Namespace Facturation.Editions.Documents.GaldeNia
                 Dim ListeEnvois As New StringBuilder()
 
                 ' Élaboration de la liste des rappels envoyés.
-                Dim ListeRappels As EditHistoSuiviFactCollection = Facture.EditionAppelCotisation.Suivis
                 ' Sorted by rank so the dates read in order. Rank 0 is the initial call, rank 1
                 ' the first reminder, and later ranks are chained with "et le". Ranks 0, 1 and 2
                 ' give "d0 suivi d'un rappel le d1 et le d2".
-                Dim ListeRappels2 As EditHistoSuiviFactCollection = EditHistoSuiviFactCollection.NewInstance(ListeRappels.OrderBy(Function(suiv) suiv.Rang))
-                For Each Suivi As IEditHistoSuivi In ListeRappels2
+                Dim ListeRappels As EditHistoSuiviFactCollection = EditHistoSuiviFactCollection.NewInstance(Facture.EditionAppelCotisation.Suivis.OrderBy(Function(suiv) suiv.Rang))
+                For Each Suivi As IEditHistoSuivi In ListeRappels
                     If (Suivi.Rang = 0) Then
                         ListeEnvois.Append(Suivi.DateHeureEdition.ToShortDateString())
                     ElseIf (Suivi.Rang = 1) Then
@@ -158,7 +157,7 @@ Namespace Facturation.Editions.Documents.GaldeNia
 
                 ' The due date is the edition date plus the delay for this rank. For example, 10
                 ' March with a 15-day delay gives 25 March.
-                .FormFieldSetValue("DtLimite1", DtEdition.AddDays(CDbl(Cotisation.DonneDelaiPaiementRappel(EditionRang))).ToShortDateString())
+                .FormFieldSetValue("DtLimite1", DtEdition.AddDays(Cotisation.DonneDelaiPaiementRappel(EditionRang)).ToShortDateString())
                 .FormFieldSetValue("SommeAPayer", Facture.RestePayer.ToCurrencyString(2))
 
             End With
